@@ -905,7 +905,7 @@ Public Class Form1
             Set(ByVal value As String)
                 正In位置 = (正In位置 And &HC7) + CDbl(value) * 8
                 逆Next位置 = 128 + 正In位置
-                逆Out位置 = (逆Next位置 And &HF8) + ((CDbl(value) - 1) And 7)
+                逆Out位置 = (逆Next位置 And &HF8) + ((正In位置 - 1) And 7)
 
             End Set
 
@@ -936,7 +936,7 @@ Public Class Form1
             Set(ByVal value As String)
                 逆In位置 = (逆In位置 And &HC7) + CDbl(value) * 8
                 正Next位置 = 逆In位置 And &H7F
-                正Out位置 = (正Next位置 And &HF8) + ((CDbl(value) - 1) And 7)
+                正Out位置 = (正Next位置 And &HF8) + ((正Next位置 + 1) And 7)
 
             End Set
 
@@ -952,7 +952,7 @@ Public Class Form1
 
                 逆In位置 = (逆In位置 And &HF8) + CDbl(value)
                 正Next位置 = 逆In位置 And &H7F
-                正Out位置 = (正Next位置 And &HF8) + ((CDbl(value) - 1) And 7)
+                正Out位置 = (正Next位置 And &HF8) + ((正Next位置 + 1) And 7)
 
             End Set
 

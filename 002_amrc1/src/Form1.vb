@@ -200,7 +200,7 @@ Public Class Form1
             Set(ByVal val As String)
                 正In位置 = (正In位置 And 199) + val * 8
                 逆Next位置 = 128 + 正In位置
-                逆Out位置 = ((逆Next位置 And &HF8) + ((val - 1) And 7))
+                逆Out位置 = ((逆Next位置 And &HF8) + ((正In位置 - 1) And 7))
             End Set
         End Property
         Public Property 区間2() As String
@@ -211,7 +211,7 @@ Public Class Form1
             Set(ByVal val As String)
                 逆In位置 = (逆In位置 And &HF8) + val
                 正Next位置 = 逆In位置 And &H7F
-                正Out位置 = ((正Next位置 And &HF8) + ((val - 1) And 7))
+                正Out位置 = ((正Next位置 And &HF8) + ((正Next位置 + 1) And 7))
             End Set
         End Property
         Public Property 路線2() As String
@@ -222,7 +222,7 @@ Public Class Form1
             Set(ByVal val As String)
                 逆In位置 = (逆In位置 And 199) + val * 8
                 正Next位置 = 逆In位置 And &H7F
-                正Out位置 = ((正Next位置 And &HF8) + ((val - 1) And 7))
+                正Out位置 = ((正Next位置 And &HF8) + ((正Next位置 + 1) And 7))
             End Set
         End Property
     End Class
