@@ -6,20 +6,26 @@ Public Class Form3
     Dim 描画順位(100) As Integer
     Dim 位置(10) As Integer
     Dim 前位置(10) As Integer
-    Dim 列車数 As Integer
+    Dim 列車数 As Integer = 5
     Public 識別色() As Brush = {Brushes.Cyan, Brushes.Green, Brushes.Red, _
                                 Brushes.Yellow, Brushes.Blue, Brushes.Violet, Brushes.LightBlue}
 
 
     Public Sub 区間表示更新(ByVal i As Integer)
-        Dim index As Integer
         列車数 = i
+        位置設定()
+        ' RunWorkerAsync throws while a previous drawing is still running.
+        BackgroundWorker1.RunWorkerAsync()
+    End Sub
+    ''' <summary>
+    ''' Takes the trains' current and previous positions for the next drawing.
+    ''' </summary>
+    Public Sub 位置設定()
+        Dim index As Integer
         For index = 0 To 列車数
             位置(index) = Form1.列車(index).現位置
             前位置(index) = Form1.列車(index).前位置
         Next
-        ' RunWorkerAsync throws while a previous drawing is still running.
-        BackgroundWorker1.RunWorkerAsync()
     End Sub
     Public Sub 表示()
         Dim 閉区間 As Integer

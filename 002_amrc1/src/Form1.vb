@@ -429,6 +429,7 @@ Public Class Form1
             列車(f) = New train(f)
         Next
         列車(0).列車設定(0, 0, 0)
+        設定読込()
         ' 設定Flag is still False here, so checking a box does not reapply combo values.
         For i As Integer = 0 To 列車数
             If 列車(i).現位置set <> 120 Then
