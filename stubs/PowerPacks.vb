@@ -20,7 +20,7 @@ Namespace Global.Microsoft.VisualBasic.PowerPacks
 
         Protected Overrides Sub OnParentChanged(e As EventArgs)
             MyBase.OnParentChanged(e)
-            AddHandler Parent.Paint, AddressOf PaintShapes
+            If Parent IsNot Nothing Then AddHandler Parent.Paint, AddressOf PaintShapes
         End Sub
 
         Private Sub PaintShapes(sender As Object, e As PaintEventArgs)

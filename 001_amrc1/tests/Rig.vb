@@ -89,7 +89,6 @@ Public NotInheritable Class Rig
                     End Function)
     End Function
 
-    Public ReadOnly Folder As String
     Private ReadOnly link As Process
     Private ctrlIn, ctrlOut As FileStream
     Private ReadOnly frames As New List(Of Byte())
@@ -98,12 +97,12 @@ Public NotInheritable Class Rig
     ''' With a controller, COM4 leads to the controller stand-in; else to CTRL.
     ''' </summary>
     Public Sub New(Optional controller As Boolean = False)
-        Folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(Folder)
+        Dim folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(folder)
         For Each name In {"設定.csv", "data.ini", "kukan.csv"}
-            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name), Path.Combine(Folder, name))
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name), Path.Combine(folder, name))
         Next
-        Directory.SetCurrentDirectory(Folder)
+        Directory.SetCurrentDirectory(folder)
         Dim peer = If(controller,
                       """EXEC:mono " & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "controller.exe") & """",
                       "pty,raw,echo=0,link=CTRL")

@@ -45,10 +45,16 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Slider_sets_the_speed_sent_in_steps()
+    Public Sub Slider_sets_the_speed_sent_in_steps_and_shows_its_value_while_it_moves()
         Using rig As New Rig()
             Dim f = rig.Running()
-            Rig.OnUi(Sub() Column(f, f.TrackBar1, 0).Value = 12)
+            Dim slider = Column(f, f.TrackBar1, 0)
+            Dim scroll = GetType(TrackBar).GetMethod("OnScroll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Rig.OnUi(Sub()
+                         slider.Value = 12
+                         scroll.Invoke(slider, {EventArgs.Empty})
+                     End Sub)
+            Assert.Equal("12", Rig.OnUi(Function() f.Label1.Text))
             rig.Report(rig.Echo())
             Assert.Equal({5, 10, 12}, {rig.NextFrame()(3), rig.NextFrame()(3), rig.NextFrame()(3)})
         End Using
