@@ -185,8 +185,7 @@ Public Class JobTests
             Dim typed = f.ポイント.ポイント情報(1)
             Rig.OnUi(Sub() table.Button4.PerformClick())
             Dim read = f.ポイント.ポイント情報(1)
-            Assert.Equal({read.正In位置, read.正Next位置, read.正Out位置, read.逆In位置, read.逆Next位置, read.逆Out位置},
-                         {typed.正In位置, typed.正Next位置, typed.正Out位置, typed.逆In位置, typed.逆Next位置, typed.逆Out位置})
+            Assert.Equal(Rig.Positions(read), Rig.Positions(typed))
             Assert.Equal(2, Rig.OnUi(Function() grid.Rows.Count))
         End Using
     End Sub

@@ -78,6 +78,13 @@ Public NotInheritable Class Rig
     End Function
 
     ''' <summary>
+    ''' A point's six positions: forward in, next, out, then reverse in, next, out.
+    ''' </summary>
+    Public Shared Function Positions(p As Form1.pnt) As Integer()
+        Return {p.正In位置, p.正Next位置, p.正Out位置, p.逆In位置, p.逆Next位置, p.逆Out位置}
+    End Function
+
+    ''' <summary>
     ''' The colour that the screen shows at a point of a form's client area.
     ''' </summary>
     Public Shared Function ColorAt(form As Form, x As Integer, y As Integer) As Integer

@@ -28,10 +28,6 @@ Public Class RuleTests
         Return {t.現位置set, t.前位置set, t.次位置set, t.次々位置set}
     End Function
 
-    Private Shared Function Positions(p As Form1.pnt) As Integer()
-        Return {p.正In位置, p.正Next位置, p.正Out位置, p.逆In位置, p.逆Next位置, p.逆Out位置}
-    End Function
-
     <Fact>
     Public Sub Safety_check_stops_for_the_next_section_and_slows_for_the_one_after()
         Dim f = Trains()
@@ -253,7 +249,7 @@ Public Class RuleTests
         typed.区間1 = "7"
         typed.路線1 = "1"
         typed.番号 = "1"
-        Assert.Equal(Positions(New Form1.pnt(1, 1, 7, 3, 0)), Positions(typed))
+        Assert.Equal(Rig.Positions(New Form1.pnt(1, 1, 7, 3, 0)), Rig.Positions(typed))
     End Sub
 
     <Fact>

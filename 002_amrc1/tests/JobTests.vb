@@ -193,8 +193,7 @@ Public Class JobTests
         reversed.区間1 = "7"
         reversed.路線1 = "1"
         For Each typed In {inOrder, reversed}
-            Assert.Equal({expected.正In位置, expected.正Next位置, expected.正Out位置, expected.逆In位置, expected.逆Next位置, expected.逆Out位置},
-                         {typed.正In位置, typed.正Next位置, typed.正Out位置, typed.逆In位置, typed.逆Next位置, typed.逆Out位置})
+            Assert.Equal(Rig.Positions(expected), Rig.Positions(typed))
         Next
     End Sub
 
