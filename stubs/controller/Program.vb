@@ -1,7 +1,8 @@
 ' Stand-in for the train controller, a device that is not here. It works on standard input and
 ' output, put behind ./COM4 by socat: each 102-byte frame from Form1 (85, 170, six trains of
 ' nine bytes, sum of bytes 2 to 100 at 101) is answered with one 100-byte report (train i at
-' 10*i, sum of bytes 0 to 98 at 99). A frame with a wrong sum is dropped. Moves go to stderr.
+' 10*i, sum of bytes 0 to 98 at 99). A frame with a wrong sum is dropped. Moves go to stderr,
+' and "ready" once it reads its input.
 Module Program
 
     ' A section takes this much speed added up over frames: about two seconds at 127.
@@ -15,6 +16,7 @@ Module Program
         Dim input = Console.OpenStandardInput()
         Dim output = Console.OpenStandardOutput()
         Dim frame(101) As Byte
+        Console.Error.WriteLine("ready")
         Do
             ' Find the 85, 170 start, then take the rest of the frame.
             If ReadByte(input) <> 85 Then Continue Do
