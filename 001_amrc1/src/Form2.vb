@@ -37,4 +37,11 @@ Public Class Form2
         Call Form1.ポイント.保存()
         DataGridView1.DataSource = Form1.ポイント.ポイント情報
     End Sub
+
+    Private Sub DataGridView1_DataBindingComplete(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewBindingCompleteEventArgs) Handles DataGridView1.DataBindingComplete
+        ' Each binding makes the columns anew; they stay editable, as pnt's setters allow.
+        For Each column As DataGridViewColumn In DataGridView1.Columns
+            column.ReadOnly = False
+        Next
+    End Sub
 End Class

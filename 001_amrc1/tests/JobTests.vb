@@ -177,7 +177,10 @@ Public Class JobTests
             Rig.OnUi(Sub()
                          table.Button1.PerformClick()
                          For c = 0 To 4
-                             grid.Rows(1).Cells(c).Value = {"2", "1", "7", "3", "0"}(c)
+                             grid.CurrentCell = grid.Rows(1).Cells(c)
+                             grid.BeginEdit(True)
+                             grid.EditingControl.Text = {"2", "1", "7", "3", "0"}(c)
+                             grid.EndEdit()
                          Next
                          table.Button5.PerformClick()
                      End Sub)
