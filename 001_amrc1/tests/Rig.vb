@@ -113,11 +113,18 @@ Public NotInheritable Class Rig
         Dim peer = If(controller,
                       """EXEC:mono " & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "controller.exe") & """",
                       "pty,raw,echo=0,link=CTRL")
-        link = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=COM4 " & peer) With {.UseShellExecute = False})
-        Do Until File.Exists("COM4") AndAlso (controller OrElse File.Exists("CTRL"))
+        link = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=COM4 " & peer) With {.UseShellExecute = False, .RedirectStandardError = controller})
+        If controller Then
+            ' As the README's start: Form1's first frame waits until the stand-in says it reads.
+            Dim ready As New ManualResetEvent(False)
+            AddHandler link.ErrorDataReceived, Sub(sender, e) If e.Data = "ready" Then ready.Set()
+            link.BeginErrorReadLine()
+            ready.WaitOne()
+            Exit Sub
+        End If
+        Do Until File.Exists("COM4") AndAlso File.Exists("CTRL")
             Thread.Sleep(20)
         Loop
-        If controller Then Exit Sub
         ctrlOut = New FileStream("CTRL", FileMode.Open, FileAccess.Write, FileShare.ReadWrite)
         ctrlIn = New FileStream("CTRL", FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         Dim reader As New Thread(AddressOf ReadFrames) With {.IsBackground = True}
