@@ -40,6 +40,8 @@ Public Class Form3
         For i = 0 To 100
             j = 描画順位(i)
             ReDim 小区間(20)
+            ' An outline of all 21 vertices has no empty point to end it.
+            閉区間 = 20
             For n = 0 To 20
                 ' An empty point ends an outline, so no vertex may lie at (0, 0).
                 If 区間(j, n).IsEmpty Then
@@ -69,6 +71,7 @@ Public Class Form3
             卓上.DrawRectangle(Pens.Blue, r)
             卓上.DrawString(区間表示(j), SystemFonts.DefaultFont, Brushes.Black, 中心(j))
         Next
+        卓上.Dispose()
     End Sub
     ''' <summary>
     ''' Low three bits give the number after the dash, bits 3 to 5 the one before; for 19, 19 And 7
@@ -87,39 +90,43 @@ Public Class Form3
         Dim p() As String
         Dim n As Integer
         ファイル = New System.IO.StreamReader("kukan.csv")
-        a = ファイル.ReadLine
-        While IsNothing(a) = False
+        ' Closed also when a line fails to read, so that the file can be mended.
+        Try
+            a = ファイル.ReadLine
+            While IsNothing(a) = False
+                p = a.Split(",")
+                ' A line without commas ends the outline rows; centres, labels and drawing order
+                ' follow.
+                If p.Length = 1 Then
+                    Exit While
+                End If
+                For k = 0 To (p.Length - 2) / 2
+                    区間(n, k).X = p(2 * k)
+                    区間(n, k).Y = p(2 * k + 1)
+                Next
+                a = ファイル.ReadLine
+                n = n + 1
+            End While
+            a = ファイル.ReadLine
             p = a.Split(",")
-            ' A line without commas ends the outline rows; centres, labels and drawing order
-            ' follow.
-            If p.Length = 1 Then
-                Exit While
-            End If
+            ' Centres shift by half the 20 by 10 label box.
             For k = 0 To (p.Length - 2) / 2
-                区間(n, k).X = p(2 * k)
-                区間(n, k).Y = p(2 * k + 1)
+                中心(k).X = Val(p(2 * k)) - 10
+                中心(k).Y = Val(p(2 * k + 1)) - 5
             Next
             a = ファイル.ReadLine
-            n = n + 1
-        End While
-        a = ファイル.ReadLine
-        p = a.Split(",")
-        ' Centres shift by half the 20 by 10 label box.
-        For k = 0 To (p.Length - 2) / 2
-            中心(k).X = Val(p(2 * k)) - 10
-            中心(k).Y = Val(p(2 * k + 1)) - 5
-        Next
-        a = ファイル.ReadLine
-        p = a.Split(",")
-        For k = 0 To p.Length - 1
-            区間表示(k) = p(k)
-        Next
-        a = ファイル.ReadLine
-        p = a.Split(",")
-        For k = 0 To p.Length - 1
-            描画順位(k) = Val(p(k))
-        Next
-        ファイル.Close()
+            p = a.Split(",")
+            For k = 0 To p.Length - 1
+                区間表示(k) = p(k)
+            Next
+            a = ファイル.ReadLine
+            p = a.Split(",")
+            For k = 0 To p.Length - 1
+                描画順位(k) = Val(p(k))
+            Next
+        Finally
+            ファイル.Close()
+        End Try
     End Sub
 
     Private Sub Form3_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
