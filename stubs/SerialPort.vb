@@ -79,6 +79,12 @@ Namespace Global.System.IO.Ports
             End SyncLock
         End Function
 
+        Public Sub DiscardInBuffer()
+            SyncLock received
+                received.Clear()
+            End SyncLock
+        End Sub
+
         Public Sub Write(buffer As Byte(), offset As Integer, count As Integer)
             writer.Write(buffer, offset, count)
             writer.Flush()

@@ -73,28 +73,29 @@ Public Class Form1
     End Sub
     Private Sub DataReceived(sender As Object, e As System.IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort1.DataReceived
 
-        ' DataReceived runs on a port thread, while receive_data writes to controls. Invoke runs
-        ' it on the UI thread, and the port thread waits until it finishes.
-        Invoke(New myDelegate(AddressOf receive_data))
+        ' DataReceived runs on a port thread, while receive_data writes to controls. BeginInvoke
+        ' queues it on the UI thread without holding the port thread, so closing the port never
+        ' waits on a UI thread that waits on it.
+        BeginInvoke(New myDelegate(AddressOf receive_data))
     End Sub
     Delegate Sub myDelegate()
 
     Sub receive_data()
-        Dim byteData(SerialPort1.BytesToRead - 1) As Byte
+        Dim byteData(RX_BYTE - 1) As Byte
         Dim i As Integer
         Dim Int_num As Integer
         Dim cksum As Integer
         Dim 部分一致 As Boolean
         Dim 全一致 As Boolean
-        ' Only a report of exactly 100 waiting bytes is processed: 10 bytes per train at offset
-        ' 10*i (speed at +0, positions at +4 to +9), with the checksum at 99. Any other count
-        ' returns without reading.
-        If UBound(byteData) <> 99 Then Exit Sub
+        ' A report is the first 100 waiting bytes: 10 bytes per train at offset 10*i (speed at
+        ' +0, positions at +4 to +9), with the checksum at 99. Fewer return without reading, and
+        ' what follows stays for the next call.
+        If SerialPort1.BytesToRead < RX_BYTE Then Exit Sub
 
 
         t_span = Now - t_check1
         t_check1 = Now
-        SerialPort1.Read(byteData, 0, SerialPort1.BytesToRead)
+        SerialPort1.Read(byteData, 0, RX_BYTE)
 
         '受信データチェック
         For i = 0 To 98
@@ -103,6 +104,9 @@ Public Class Form1
         cksum = cksum Mod 256
         If byteData(99) <> cksum Then
             Label2.Text = "RX_Error"
+            ' The bytes were not a whole report, so what waits is dropped: the next report starts
+            ' afresh.
+            SerialPort1.DiscardInBuffer()
             Exit Sub
         End If
 

@@ -58,6 +58,13 @@ Public Class JobTests
             Assert.Equal(50, f.列車(1).Realスピード)
             Assert.Equal(3, Rig.OnUi(Function() Boxes(f)(1).Kukan))
             Assert.Equal("05:04:06:07", Rig.OnUi(Function() f.Label2.Text))
+            ' A stray byte ahead of a report spoils it, and the next report is taken whole.
+            rig.Report(rig.Echo(), before:={0})
+            Assert.Equal("RX_Error", Rig.OnUi(Function() f.Label2.Text))
+            r = rig.Echo()
+            r(10) = 60
+            rig.Report(r)
+            Assert.Equal(60, f.列車(1).Realスピード)
         End Using
     End Sub
 

@@ -221,18 +221,21 @@ Public NotInheritable Class Rig
 
     ''' <summary>
     ''' Sends a report, byte 99 set to the sum of bytes 0 to 98 unless a wrong one is asked for,
-    ''' and waits until Form1's DataReceived handler has run.
+    ''' after the given bytes, and waits until the receive_data that Form1's DataReceived handler
+    ''' queued has run.
     ''' </summary>
-    Public Sub Report(r As Byte(), Optional badSum As Boolean = False)
+    Public Sub Report(r As Byte(), Optional badSum As Boolean = False, Optional before As Byte() = Nothing)
         r(99) = (r.Take(99).Sum(Function(b) CInt(b)) + If(badSum, 1, 0)) Mod 256
         Dim taken As New ManualResetEvent(False)
         Dim handler As Ports.SerialDataReceivedEventHandler = Sub(s, e) taken.Set()
         Dim port = Form1.SerialPort1
         AddHandler port.DataReceived, handler
-        ctrlOut.Write(r, 0, 100)
+        Dim bytes = If(before, {}).Concat(r).ToArray()
+        ctrlOut.Write(bytes, 0, bytes.Length)
         ctrlOut.Flush()
         Assert.True(taken.WaitOne(5000))
         RemoveHandler port.DataReceived, handler
+        OnUi(Function() True)
     End Sub
 
     ''' <summary>

@@ -454,26 +454,28 @@ Public Class Form1
     Dim 設定Flag As Boolean
 
     Private Sub DataReceived(sender As Object, e As IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort1.DataReceived
-        ' Serial events arrive on a worker thread. Invoke runs the handler on the UI thread, so it
-        ' never runs at the same time as Timer1_Tick.
-        Me.Invoke(New myDelegate(AddressOf receive_data))
+        ' Serial events arrive on a worker thread. BeginInvoke queues the handler on the UI thread,
+        ' so it never runs at the same time as Timer1_Tick, and the worker thread does not wait on
+        ' it, so closing the port cannot hang.
+        Me.BeginInvoke(New myDelegate(AddressOf receive_data))
     End Sub
     Public Sub receive_data()
         Dim sum, i As Integer
-        Dim rx_array(SerialPort1.BytesToRead - 1) As Byte
+        Dim rx_array(RX_BYTE - 1) As Byte
         Dim i1, i2, i3, i4 As Integer
         Dim y, s As String
 
 
-        ' A frame is handled only when exactly 100 bytes are waiting; otherwise nothing is read
-        ' and the bytes stay in the port buffer.
-        If UBound(rx_array) <> 99 Then Exit Sub
+        ' A frame is the first 100 waiting bytes; with fewer nothing is read and the bytes stay in
+        ' the port buffer.
+        If SerialPort1.BytesToRead() < RX_BYTE Then Exit Sub
 
         t_span = Now - t_check1
         t_check1 = Now
 
-        SerialPort1.Read(rx_array, 0, SerialPort1.BytesToRead())
-        ' Byte 99 must equal the sum of bytes 0 to 98 modulo 256, or the whole frame is dropped.
+        SerialPort1.Read(rx_array, 0, RX_BYTE)
+        ' Byte 99 must equal the sum of bytes 0 to 98 modulo 256, or the whole frame is dropped,
+        ' with what waits after it, so that the next frame starts afresh.
         For i = 0 To 98
             sum = sum + rx_array(i)
         Next
@@ -481,6 +483,7 @@ Public Class Form1
 
         If rx_array(99) <> sum Then
             Label2.Text = "RX_Error"
+            SerialPort1.DiscardInBuffer()
             Exit Sub
         End If
 
@@ -826,7 +829,8 @@ Public Class Form1
     End Sub
 
     Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
-        Form3.BackgroundWorker1.RunWorkerAsync()
+        ' A click while the map is still being drawn is skipped.
+        If Form3.BackgroundWorker1.IsBusy = False Then Form3.BackgroundWorker1.RunWorkerAsync()
     End Sub
 
     Private Sub Button5_Click(sender As Object, e As EventArgs) Handles Button5.Click

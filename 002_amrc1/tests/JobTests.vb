@@ -41,6 +41,13 @@ Public Class JobTests
             rig.Report(r)
             Assert.Equal("3", Rig.OnUi(Function() Column(f, f.ComboBox2, 1).Text))
             Assert.True(Rig.WaitFor(Function() Rig.ColorAt(f, 35, 330) = Color.FromArgb(255, 128, 128).ToArgb()))
+            ' A stray byte ahead of a report spoils it, and the next report is taken whole.
+            rig.Report(rig.Echo(), before:={0})
+            Assert.Equal("RX_Error", Rig.OnUi(Function() f.Label2.Text))
+            r = rig.Echo()
+            r(14) = &H44
+            rig.Report(r)
+            Assert.Equal("4", Rig.OnUi(Function() Column(f, f.ComboBox2, 1).Text))
         End Using
     End Sub
 
@@ -144,7 +151,11 @@ Public Class JobTests
             rig.Report(r)
             Assert.True(Rig.WaitFor(Function() Not map.BackgroundWorker1.IsBusy))
             Rig.OnUi(Sub() map.Refresh())
-            Rig.OnUi(Sub() f.Button4.PerformClick())
+            ' A second click while the first drawing runs is skipped.
+            Rig.OnUi(Sub()
+                         f.Button4.PerformClick()
+                         f.Button4.PerformClick()
+                     End Sub)
             Assert.True(Rig.WaitFor(Function() Rig.ColorAt(map, 160, 115) = Color.Cyan.ToArgb()))
             Assert.Equal(Color.LightBlue.ToArgb(), Rig.ColorAt(map, 50, 25))
         End Using
