@@ -41,7 +41,6 @@ Public Class Form1
         ' DataReceived fires once 100 bytes, one full report, are buffered.
         SerialPort1.ReceivedBytesThreshold = RX_BYTE
 
-        Dim Index As Integer = RX_BYTE
         ReDim 列車(5)
         ReDim Inidata(5)
         For i As Integer = 0 To 5
@@ -86,7 +85,6 @@ Public Class Form1
         Dim Int_num As Integer
         Dim cksum As Integer
         Dim 部分一致 As Boolean
-        Dim 全一致 As Boolean
         ' A report is the first 100 waiting bytes: 10 bytes per train at offset 10*i (speed at
         ' +0, positions at +4 to +9), with the checksum at 99. Fewer return without reading, and
         ' what follows stays for the next call.

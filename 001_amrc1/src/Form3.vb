@@ -29,7 +29,6 @@ Public Class Form3
     End Sub
     Public Sub 表示()
         Dim 閉区間 As Integer
-        Dim 配列長 As Integer
         Dim i As Integer
         Dim j As Integer
         Dim index As Integer

@@ -307,7 +307,6 @@ Public Class Form1
         Dim f As Integer
         Dim dist As Integer
         Dim shapecontainer As PowerPacks.ShapeContainer
-        Dim back_color As Color
 
         受信BYTE = 10
         SerialPort1.PortName = "COM4"
@@ -463,7 +462,6 @@ Public Class Form1
         Dim sum, i As Integer
         Dim rx_array(RX_BYTE - 1) As Byte
         Dim i1, i2, i3, i4 As Integer
-        Dim y, s As String
 
 
         ' A frame is the first 100 waiting bytes; with fewer nothing is read and the bytes stay in
@@ -626,7 +624,7 @@ Public Class Form1
         Dim tx_array(TX_BYTE + 1) As Byte
         Dim disp_array(5) As Byte
         Dim step1, step2 As Integer
-        Dim i, k1 As Integer
+        Dim i As Integer
 
         step1 = 5
         step2 = 10
@@ -741,7 +739,7 @@ Public Class Form1
     ''' </summary>
     Public Function 安全確認(ByVal n) As String
         Dim i As Integer
-        Dim result1, result2 As String
+        Dim result1 As String
         Dim hit1, hit2 As Boolean
 
         hit1 = False
