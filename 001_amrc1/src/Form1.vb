@@ -41,9 +41,9 @@ Public Class Form1
         ' DataReceived fires once 100 bytes, one full report, are buffered.
         SerialPort1.ReceivedBytesThreshold = RX_BYTE
 
-        ReDim 列車(5)
-        ReDim Inidata(5)
-        For i As Integer = 0 To 5
+        ReDim 列車(列車数)
+        ReDim Inidata(列車数)
+        For i As Integer = 0 To 列車数
             cont1.Add(New contbox.UserControl1(i))
             cont1(i).Left = i * (cont1(0).Width + 2)
             Me.Controls.Add(cont1(i))
@@ -63,7 +63,7 @@ Public Class Form1
         Form3.Show()
         Form3.Location = New Point(Location.X + Size.Width + 12, Location.Y)
 
-        For i As Integer = 0 To 5
+        For i As Integer = 0 To 列車数
             cont1(i).Train_Color = 列車(i).表示色
             Form3.識別色(i) = New SolidBrush(列車(i).表示色)
         Next
@@ -123,14 +123,14 @@ Public Class Form1
             End If
 
 
-            For i = 0 To 5
+            For i = 0 To 列車数
                 列車(i).現位置 = byteData(受信BYTE * i + 4)
                 列車(i).前位置 = byteData(受信BYTE * i + 5)
             Next
             区間表示()
 
         Else
-            For i = 0 To 5
+            For i = 0 To 列車数
 
                 列車(i).Realスピード = byteData(受信BYTE * i)
 
@@ -161,7 +161,7 @@ Public Class Form1
 
             Next
 
-            For i = 0 To 5
+            For i = 0 To 列車数
 
                 ' ポイント states: 0 idle, 1 requested by the button, 2 cleared and waiting for the
                 ' timer to send header 28, 3 passing until the exit is reached, 4 blocked. State 4
@@ -204,7 +204,7 @@ Public Class Form1
 
             Next
 
-            For i = 0 To 5
+            For i = 0 To 列車数
                 If 列車(i).ポイント = 4 Then
                     列車(i).安全 = "停止"
                 Else
@@ -249,7 +249,7 @@ Public Class Form1
         ' If the redraw is still running, this update is skipped rather than queued.
         If Not Form3.BackgroundWorker1.IsBusy Then
 
-            Form3.区間表示更新(5)
+            Form3.区間表示更新(列車数)
 
         End If
 
@@ -262,7 +262,7 @@ Public Class Form1
         Dim sum As Integer
 
         Dim txBuf(RX_BYTE + 3) As Byte
-        Dim txHeader(5) As Byte
+        Dim txHeader(列車数) As Byte
         Dim Step_up As Integer
         Dim Step_down As Integer
 
@@ -271,7 +271,7 @@ Public Class Form1
 
         ' Each 200 ms tick ramps toward スピード, up by 5 and down by 10, clamped at the target. Going
         ' from 0 to 35 takes 7 ticks (1.4 s), and from 35 to 0 takes 4 ticks.
-        For i = 0 To 5
+        For i = 0 To 列車数
             If 列車(i).Remスピード < 列車(i).スピード Then
                 列車(i).Remスピード += Step_up
 
@@ -291,7 +291,7 @@ Public Class Form1
         Next
 
 
-        For i = 0 To 5
+        For i = 0 To 列車数
 
             txHeader(i) = 8
 
@@ -331,7 +331,7 @@ Public Class Form1
         txBuf(0) = 85
         txBuf(1) = 170
         j = 2
-        For i = 0 To 5
+        For i = 0 To 列車数
             txBuf(j) = txHeader(i)
             j += 1
 
@@ -465,7 +465,7 @@ Public Class Form1
         Dim num1 As Integer
 
         Dim count As Integer = 0
-        For i As Integer = 0 To 5
+        For i As Integer = 0 To 列車数
 
             If i <> n Then
                 If (次 And &H3F) = (列車(i).現位置 And &H3F) Then 危険Flag = True
@@ -506,7 +506,7 @@ Public Class Form1
         ' without a line stay at &H78. Lines are applied in order, so earlier trains affect the
         ' phase 相確認 gives later ones.
         Dim sr As New System.IO.StreamReader("設定.csv", System.Text.Encoding.GetEncoding("Shift-JIS"))
-        For i As Integer = 0 To 5
+        For i As Integer = 0 To 列車数
             buf1 = sr.ReadLine()
             If IsNothing(buf1) Then Exit For
             buf = buf1.Split(",")
@@ -520,7 +520,7 @@ Public Class Form1
         Dim a, r, g, b As String
         Dim sw As New System.IO.StreamWriter("設定.csv")
 
-        For i As Integer = 0 To 5
+        For i As Integer = 0 To 列車数
             ' Fields are written in the order 列車設定 takes them: direction bit, route, section. Str
             ' puts a leading space before non-negative numbers.
             Dim 路線 As String = Str((列車(i).現位置set And &H80) / 128)

@@ -622,7 +622,7 @@ Public Class Form1
         Dim sum As Integer
         Dim tx_b As Integer
         Dim tx_array(TX_BYTE + 1) As Byte
-        Dim disp_array(5) As Byte
+        Dim disp_array(列車数) As Byte
         Dim step1, step2 As Integer
         Dim i As Integer
 
