@@ -400,12 +400,11 @@ Public Class Form1
     End Sub
 
     Private Sub Color_DClick(index As Integer)
-        Dim col_r As ColorDialog = ColorDialog1
-        col_r.AllowFullOpen = True
-        col_r.Color = cont1(index).Train_Color
-        If col_r.ShowDialog = DialogResult.OK Then
-            cont1(index).Train_Color = col_r.Color
-            列車(index).表示色 = col_r.Color
+        ColorDialog1.AllowFullOpen = True
+        ColorDialog1.Color = cont1(index).Train_Color
+        If ColorDialog1.ShowDialog = DialogResult.OK Then
+            cont1(index).Train_Color = ColorDialog1.Color
+            列車(index).表示色 = ColorDialog1.Color
             Form3.識別色(index) = New SolidBrush(列車(index).表示色)
             区間表示()
 

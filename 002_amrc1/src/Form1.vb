@@ -47,7 +47,7 @@ Public Class Form1
             Dim db As Integer
 
             db = 現位置 And &HF8
-            If ((現位置) And &H80) = 0 Then
+            If (現位置 And &H80) = 0 Then
                 次々位置set = ((次々位置 + 1) And 7) + db
             Else
                 次々位置set = ((次々位置 - 1) And 7) + db
@@ -63,7 +63,7 @@ Public Class Form1
             現位置set = 前位置 Xor 128
             前位置set = 現位置 Xor 128
             db = 現位置set And &HF8
-            If ((現位置set) And &H80) = 0 Then
+            If (現位置set And &H80) = 0 Then
                 次位置set = ((現位置set + 1) And 7) + db
                 次々位置set = ((現位置set + 2) And 7) + db
             Else
@@ -318,8 +318,7 @@ Public Class Form1
 
         SerialPort1.ReceivedBytesThreshold = RX_BYTE
 
-        ' Column spacing reuses RX_BYTE: 100 pixels per train.
-        dist = RX_BYTE
+        dist = 100
 
         ReDim 列車(列車数)
         ReDim Inidata(列車数)
@@ -591,7 +590,7 @@ Public Class Form1
                 End Select
 
                 ' Example: speed 64 on a 149-pixel frame gives about 75 pixels.
-                Shape2(i).Height = (列車(i).Realスピード) / Slider1(i).Maximum * Shape1(i).Height
+                Shape2(i).Height = 列車(i).Realスピード / Slider1(i).Maximum * Shape1(i).Height
                 Shape2(i).Top = Shape1(i).Top + Shape1(i).Height - Shape2(i).Height
 
                 If (列車(i).現位置 And &H80) Then
@@ -770,8 +769,8 @@ Public Class Form1
     ''' </summary>
     Public Function ポイント安全(ByVal 次 As Object, ByVal n As Object)
         Dim i As Integer
-        Dim hit As Object = False
-        Dim result As Object
+        Dim hit As Boolean = False
+        Dim result As Integer
         Dim 同路線数 As Integer
         Dim 同路線 As Integer
 
