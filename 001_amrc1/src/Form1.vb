@@ -460,7 +460,6 @@ Public Class Form1
     ''' </summary>
     Function ポイント安全(次, n)
         Dim 危険Flag As Boolean = False
-        Dim 減速Flag As Boolean = False
         Dim num1 As Integer
 
         Dim count As Integer = 0
