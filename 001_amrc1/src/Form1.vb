@@ -521,7 +521,7 @@ Public Class Form1
         For i As Integer = 0 To 列車数
             ' Fields are written in the order 列車設定 takes them: direction bit, route, section. Str
             ' puts a leading space before non-negative numbers.
-            Dim 路線 As String = Str((列車(i).現位置set And &H80) / 128)
+            Dim 方向 As String = Str((列車(i).現位置set And &H80) / 128)
             Dim 路線位置 As String = Str((列車(i).現位置set And &H38) / 8)
             Dim 区間 As String = Str(列車(i).現位置set And &H7)
             a = Str(列車(i).表示色.A)
@@ -529,7 +529,7 @@ Public Class Form1
             g = Str(列車(i).表示色.G)
             b = Str(列車(i).表示色.B)
 
-            sw.WriteLine(路線 & "," & 路線位置 & "," & 区間 & "," & a & "," & r & "," & g & "," & b)
+            sw.WriteLine(方向 & "," & 路線位置 & "," & 区間 & "," & a & "," & r & "," & g & "," & b)
         Next
         sw.Close()
     End Sub
@@ -589,11 +589,11 @@ Public Class Form1
         Public 表示色 As Color
 
         Public Sub 列車設定(d As Integer, ro As Integer, pos As Integer)
-            Dim cnt As Integer
-            cnt = Form1.相確認(ro, Index)
-            If cnt = -1 Then Exit Sub
+            Dim 相 As Integer
+            相 = Form1.相確認(ro, Index)
+            If 相 = -1 Then Exit Sub
 
-            If cnt = 2 Then
+            If 相 = 2 Then
 
                 Me.現位置 = &H78
                 Me.前位置 = &H78
@@ -606,14 +606,14 @@ Public Class Form1
                 Me.次々位置set = &H78
 
             Else
-                ' Position byte layout: bit 7 is direction (128*d), bit 6 is phase (64*cnt), bits
+                ' Position byte layout: bit 7 is direction (128*d), bit 6 is phase (64*相), bits
                 ' 3-5 are route and bits 0-2 are section. Neighbouring sections wrap within the
-                ' route. For example, d=0, cnt=1, ro=2, pos=7 gives 現位置set &H57, 前位置set &H56,
+                ' route. For example, d=0, 相=1, ro=2, pos=7 gives 現位置set &H57, 前位置set &H56,
                 ' 次位置set &H50 and 次々位置set &H51.
-                Me.現位置set = 128 * d + 64 * cnt + 8 * ro + pos
-                Me.前位置set = 128 * d + 64 * cnt + 8 * ro + ((pos - 1) And 7)
-                Me.次位置set = 128 * d + 64 * cnt + 8 * ro + ((pos + 1) And 7)
-                Me.次々位置set = 128 * d + 64 * cnt + 8 * ro + ((pos + 2) And 7)
+                Me.現位置set = 128 * d + 64 * 相 + 8 * ro + pos
+                Me.前位置set = 128 * d + 64 * 相 + 8 * ro + ((pos - 1) And 7)
+                Me.次位置set = 128 * d + 64 * 相 + 8 * ro + ((pos + 1) And 7)
+                Me.次々位置set = 128 * d + 64 * 相 + 8 * ro + ((pos + 2) And 7)
 
             End If
         End Sub

@@ -28,15 +28,15 @@ Public Class Form1
         ''' trains must exist before this is called.
         ''' </summary>
         Public Sub 列車設定(ByVal d As Integer, ByVal ro As Integer, ByVal pos As Integer)
-            Dim soh As Integer
+            Dim 相 As Integer
 
-            soh = Form1.相確認(ro, Index)
-            Form1.signal_label(Index).Text = soh
+            相 = Form1.相確認(ro, Index)
+            Form1.signal_label(Index).Text = 相
 
-            現位置set = 128 * d + 64 * soh + 8 * ro + pos
-            前位置set = 128 * d + 64 * soh + 8 * ro + ((pos - 1) And 7)
-            次位置set = 128 * d + 64 * soh + 8 * ro + ((pos + 1) And 7)
-            次々位置set = 128 * d + 64 * soh + 8 * ro + ((pos + 2) And 7)
+            現位置set = 128 * d + 64 * 相 + 8 * ro + pos
+            前位置set = 128 * d + 64 * 相 + 8 * ro + ((pos - 1) And 7)
+            次位置set = 128 * d + 64 * 相 + 8 * ro + ((pos + 1) And 7)
+            次々位置set = 128 * d + 64 * 相 + 8 * ro + ((pos + 2) And 7)
         End Sub
         ''' <summary>
         ''' Moves next-next one section in the direction of travel, wrapping within eight sections
@@ -44,13 +44,13 @@ Public Class Form1
         ''' positions are left unchanged.
         ''' </summary>
         Public Sub 区間変更()
-            Dim db As Integer
+            Dim ro As Integer
 
-            db = 現位置 And &HF8
+            ro = 現位置 And &HF8
             If (現位置 And &H80) = 0 Then
-                次々位置set = ((次々位置 + 1) And 7) + db
+                次々位置set = ((次々位置 + 1) And 7) + ro
             Else
-                次々位置set = ((次々位置 - 1) And 7) + db
+                次々位置set = ((次々位置 - 1) And 7) + ro
             End If
         End Sub
         ''' <summary>
@@ -59,16 +59,16 @@ Public Class Form1
         ''' &amp;H93, &amp;H91, &amp;H90. 逆転 = 3 makes Timer1 send one full transfer.
         ''' </summary>
         Public Sub 逆転処理()
-            Dim db As Integer
+            Dim ro As Integer
             現位置set = 前位置 Xor 128
             前位置set = 現位置 Xor 128
-            db = 現位置set And &HF8
+            ro = 現位置set And &HF8
             If (現位置set And &H80) = 0 Then
-                次位置set = ((現位置set + 1) And 7) + db
-                次々位置set = ((現位置set + 2) And 7) + db
+                次位置set = ((現位置set + 1) And 7) + ro
+                次々位置set = ((現位置set + 2) And 7) + ro
             Else
-                次位置set = ((現位置set - 1) And 7) + db
-                次々位置set = ((現位置set - 2) And 7) + db
+                次位置set = ((現位置set - 1) And 7) + ro
+                次々位置set = ((現位置set - 2) And 7) + ro
             End If
             逆転 = 3
         End Sub
@@ -77,12 +77,12 @@ Public Class Form1
         ''' position; 191 clears bit 6 before it is added back.
         ''' </summary>
         Public Sub 相変更()
-            Dim db As Integer
-            db = ((現位置 Xor 64) And 64)
-            現位置set = ((現位置 And 191) + db)
-            前位置set = ((前位置 And 191) + db)
-            次位置set = ((次位置 And 191) + db)
-            次々位置set = ((次々位置 And 191) + db)
+            Dim aux As Integer
+            aux = ((現位置 Xor 64) And 64)
+            現位置set = ((現位置 And 191) + aux)
+            前位置set = ((前位置 And 191) + aux)
+            次位置set = ((次位置 And 191) + aux)
+            次々位置set = ((次々位置 And 191) + aux)
             相変更FLAG = True
         End Sub
         ''' <summary>
@@ -276,28 +276,28 @@ Public Class Form1
     ''' </summary>
     Public Function 相確認(ByVal ro As Integer, ByVal i As Integer) As Integer
         Dim j As Integer
-        Dim hits As Integer
+        Dim 相 As Integer
 
-        hits = -1
+        相 = -1
         For j = 0 To 列車数
             If j <> i Then
                 If (8 * ro) = (列車(j).現位置set And &H38) Then
-                    If hits <> -1 Then
+                    If 相 <> -1 Then
                         MsgBox("相が重複しました。")
                         End
                     End If
                     If (列車(j).現位置set And &H40) = 0 Then
-                        hits = 1
+                        相 = 1
                     Else
-                        hits = 0
+                        相 = 0
                     End If
                 End If
             End If
         Next
-        If hits = -1 Then
-            hits = 0
+        If 相 = -1 Then
+            相 = 0
         End If
-        Return hits
+        Return 相
     End Function
     Private Sub Form1_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         SerialPort1.Close()
