@@ -621,7 +621,7 @@ Public Class Form1
         Dim sum As Integer
         Dim tx_b As Integer
         Dim tx_array(TX_BYTE + 1) As Byte
-        Dim disp_array(列車数) As Byte
+        Dim txHeader(列車数) As Byte
         Dim step1, step2 As Integer
         Dim i As Integer
 
@@ -649,30 +649,30 @@ Public Class Form1
         ' cleared here, so it goes out on one tick only. A turnout in state 2 overrides all of
         ' these, and &H20 is always added, so the values sent are 40, 63, 56 or 60.
         For i = 0 To 列車数
-            disp_array(i) = 8
+            txHeader(i) = 8
             ' The order sets the priority: start-up, checkbox transfer, phase change, reversal,
             ' then block change.
             If 初期 Then
-                disp_array(i) = 31
+                txHeader(i) = 31
             ElseIf (全転送(i) = True) Then
-                disp_array(i) = 31
+                txHeader(i) = 31
                 全転送(i) = False
             ElseIf (列車(i).相変更FLAG = True) Then
-                disp_array(i) = 31
+                txHeader(i) = 31
                 列車(i).相変更FLAG = False
             ElseIf 列車(i).逆転 = 3 Then
-                disp_array(i) = 31
+                txHeader(i) = 31
                 列車(i).逆転 = 0
 
             ElseIf 列車(i).区間変化 = &H80 Then
-                disp_array(i) = 24
+                txHeader(i) = 24
                 列車(i).区間変化 = 0
             End If
             If 列車(i).ポイント = 2 Then
-                disp_array(i) = &H1C
+                txHeader(i) = &H1C
                 列車(i).ポイント = 3
             End If
-            disp_array(i) = disp_array(i) Or &H20
+            txHeader(i) = txHeader(i) Or &H20
         Next
 
         tx_array(0) = &H55
@@ -680,7 +680,7 @@ Public Class Form1
         tx_b = 2
 
         For i = 0 To 列車数
-            tx_array(tx_b) = disp_array(i) : tx_b = tx_b + 1
+            tx_array(tx_b) = txHeader(i) : tx_b = tx_b + 1
             tx_array(tx_b) = 列車(i).Remスピード : tx_b = tx_b + 1
             tx_array(tx_b) = 列車(i).現位置set : tx_b = tx_b + 1
             tx_array(tx_b) = 列車(i).前位置set : tx_b = tx_b + 1
